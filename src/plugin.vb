@@ -56,9 +56,16 @@ Public Class Plugin
         Dim total As Double
         For counter = 2 To 25
             Try
-                drv = m_FSO.Drives(CStr(Chr(65 + counter)))
+                ' Drives() throws for a letter with no drive; one that is gone, such as an unplugged
+                ' stick, is left Nothing and reset below like a drive that is not ready.
+                drv = Nothing
+                Try
+                    drv = m_FSO.Drives(CStr(Chr(65 + counter)))
+                Catch ex As Exception
+
+                End Try
                 ' Only ready drives count toward the totals.
-                If drv.IsReady Then
+                If drv IsNot Nothing AndAlso drv.IsReady Then
                     total = total + CDbl(drv.TotalSize)
                     free = free + CDbl(drv.FreeSpace)
                     ' Fixed and Remote exclude each other, so a drive adds to at most one of these
@@ -81,7 +88,7 @@ Public Class Plugin
                         ds.SetValue("DiskInfo." + Chr(65 + counter) + "Drive.VolumeName", drv.VolumeName)
                     End If
                 Else
-                    ' A drive that is not ready has its values reset, so the display does not keep
+                    ' A drive that is not ready or gone has its values reset, so the display does not keep
                     ' the last values it had while ready.
                     If isreg(counter) Then
                         ds.SetValue("DiskInfo." + Chr(65 + counter) + "Drive.IsReady", False)

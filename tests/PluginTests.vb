@@ -64,6 +64,11 @@ Public Class PluginTests
         Assert.NotEqual(Of Object)(values("DiskInfo.CDrive.SerialNumber"), values("DiskInfo.DDrive.SerialNumber"))
         Assert.Equal(Of Object)(False, values("DiskInfo.EDrive.IsReady"))
         Assert.Equal(6, values.Where(Function(p) p.Key.StartsWith("DiskInfo.EDrive.") AndAlso p.Value Is Nothing).Count())
+        ' A drive that is gone, such as an unplugged stick, is reset too.
+        Environment.SetEnvironmentVariable("SCRIPTING_DRIVES", "C=/;E=/nonexistent")
+        plugin.UpdateData(Me)
+        Assert.Equal(Of Object)(False, values("DiskInfo.DDrive.IsReady"))
+        Assert.Equal(6, values.Where(Function(p) p.Key.StartsWith("DiskInfo.DDrive.") AndAlso p.Value Is Nothing).Count())
     End Sub
 
     <Fact>
