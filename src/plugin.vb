@@ -79,7 +79,7 @@ Public Class Plugin
                         freenet = freenet + CDbl(drv.FreeSpace)
                     End If
                     If isreg(counter) Then
-                        ds.SetValue("DiskInfo." + Chr(65 + counter) + "Drive.IsReady", CBool(drv.IsReady))
+                        ds.SetValue("DiskInfo." + Chr(65 + counter) + "Drive.IsReady", drv.IsReady)
                         ds.SetValue("DiskInfo." + Chr(65 + counter) + "Drive.TotalSpace", drv.TotalSize)
                         ds.SetValue("DiskInfo." + Chr(65 + counter) + "Drive.FreeSpace", drv.FreeSpace)
                         ds.SetValue("DiskInfo." + Chr(65 + counter) + "Drive.DriveType", drv.DriveType)
