@@ -34,7 +34,7 @@ Namespace Scripting
 
         Friend Sub New(path As String)
             Dim info As New IO.DriveInfo(path)
-            IsReady = IO.Directory.Exists(path) AndAlso info.IsReady
+            IsReady = info.IsReady
             If Not IsReady Then Return
             TotalSize = info.TotalSize
             FreeSpace = info.AvailableFreeSpace
